@@ -29,6 +29,11 @@ Public Module UiHelper
         target.GetType().GetProperty(name, Flags).SetValue(target, value)
     End Sub
 
+    ' A file of the build's output beside the tests: the updater, UpdateServer, AIOApp
+    Public Function Built(name As String) As String
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name)
+    End Function
+
     Public Function CallMember(target As Object, name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, Flags).Invoke(target, args)
     End Function
@@ -67,5 +72,33 @@ Public Class MessageBoxAnswerer
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Ticker.Dispose()
+    End Sub
+End Class
+
+' UpdateServer serving the folder "served" of the test's folder on a free local port; the updater's
+' setting points at it while it runs
+Public Class UpdateServerProcess
+    Implements IDisposable
+    Public ReadOnly Folder As String = Path.GetFullPath("served")
+    Public ReadOnly Prefix As String
+    Private ReadOnly Server As Process
+
+    Public Sub New()
+        Directory.CreateDirectory(Folder)
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Prefix = $"http://127.0.0.1:{port}/"
+        Server = Process.Start(New ProcessStartInfo("mono", $"""{Built("UpdateServer.exe")}"" ""{Folder}"" {port}") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        Server.StandardOutput.ReadLine() ' it says so once it listens
+        Environment.SetEnvironmentVariable("AIOAPP_FILE_LIST_URL", Prefix & "required_files.json")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("AIOAPP_FILE_LIST_URL", Nothing)
+        Server.Kill()
+        Server.WaitForExit()
     End Sub
 End Class

@@ -418,7 +418,7 @@ Public Class Form_UpdateCheck
 
         Try
             ' Updated GitHub URL for required_files.json
-            Dim fileListUrl As String = "https://raw.githubusercontent.com/DorbeLor/AIOApp/Dl/required_files.json"
+            Dim fileListUrl As String = If(Environment.GetEnvironmentVariable("AIOAPP_FILE_LIST_URL"), "https://raw.githubusercontent.com/DorbeLor/AIOApp/Dl/required_files.json")
             Dim fileListWrapper As FileListWrapper = Await DownloadAndParseJsonFromUrl(fileListUrl)
 
             If fileListWrapper Is Nothing OrElse fileListWrapper.files Is Nothing OrElse fileListWrapper.files.Count = 0 Then
