@@ -1,31 +1,42 @@
-' Job: download and install, then a second start that finds everything present. The updater runs as a
-' child process (its paths end in Environment.Exit) on the tests' display; xdotool answers its dialogs.
+' Jobs: download and install, then a second start that finds everything present; a failed download's
+' Retry and Cancel. The updater runs as a child process (its paths end in Environment.Exit) on the
+' tests' display; xdotool answers its dialogs.
 Public Class InstallTests
-    ' Each step presses Return on the window of that title until it is gone; "Download!" clicks the
-    ' Download button until the window of the next step is there
-    Private Shared Function RunUpdater(ParamArray steps() As String) As (ExitCode As Integer, Output As String)
-        Dim start As New ProcessStartInfo("mono", $"""{Built("AioAppUpdater.exe")}""") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = Environment.CurrentDirectory}
-        start.EnvironmentVariables("HOME") = Environment.CurrentDirectory
-        Using updater As Process = Process.Start(start)
-            Dim output = updater.StandardOutput.ReadToEndAsync()
-            Try
-                For i = 0 To steps.Length - 1
-                    Dim title As String = steps(i)
-                    If title = "Download!" Then
-                        Repeat("search --name ""^Update AIO App: Check And Download$"" mousemove --window %1 182 245 click 1", Function() Shown(steps(i + 1)))
-                    Else
-                        Assert.True(PumpUntil(Function() Shown(title), 30), title)
-                        Repeat($"search --name ""^{title}$"" key --window %1 Return", Function() Not Shown(title))
-                    End If
-                Next
-                Assert.True(updater.WaitForExit(60000))
-                Return (updater.ExitCode, output.Result)
-            Finally
-                If Not updater.HasExited Then updater.Kill()
-            End Try
-        End Using
-    End Function
+    Private Class Updater
+        Implements IDisposable
+        Private ReadOnly Child As Process
+        Private ReadOnly Output As Task(Of String)
+
+        ' In the current folder, which is its HOME too
+        Public Sub New()
+            Dim start As New ProcessStartInfo("mono", $"""{Built("AioAppUpdater.exe")}""") With {
+                .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = Environment.CurrentDirectory}
+            start.EnvironmentVariables("HOME") = Environment.CurrentDirectory
+            Directory.CreateDirectory("Desktop")
+            Child = Process.Start(start)
+            Output = Child.StandardOutput.ReadToEndAsync()
+        End Sub
+
+        ' Presses the key on the window of that title until it is gone
+        Public Sub Answer(title As String, Optional key As String = "Return")
+            Assert.True(PumpUntil(Function() Shown(title), 30), title)
+            Repeat($"search --name ""^{title}$"" key --window %1 {key}", Function() Not Shown(title))
+        End Sub
+
+        Public Sub ClickDownload(untilShown As String)
+            Repeat("search --name ""^Update AIO App: Check And Download$"" mousemove --window %1 182 245 click 1", Function() Shown(untilShown))
+        End Sub
+
+        Public Function Finish() As (ExitCode As Integer, Output As String)
+            Assert.True(Child.WaitForExit(60000))
+            Return (Child.ExitCode, Output.Result)
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Not Child.HasExited Then Child.Kill()
+            Child.Dispose()
+        End Sub
+    End Class
 
     Private Shared Function Shown(title As String) As Boolean
         Return Xdotool($"search --name ""^{title}$""") = 0
@@ -49,30 +60,83 @@ Public Class InstallTests
         End Using
     End Function
 
+    Private Shared Function Started(folder As TestFolder) As String
+        Return $"AIOApp 2.1.0.0 started in {folder.FullName}"
+    End Function
+
     <Fact>
     Public Sub InstallsEveryListedFileThenFindsThemPresent()
         Using folder As New TestFolder(), server As New UpdateServerProcess()
             For Each name In {"AIOApp.exe", "AIOApp.exe.config"}
                 File.Copy(Built(name), Path.Combine(server.Folder, name))
             Next
-            Directory.CreateDirectory("Desktop")
-            Dim started As String = $"AIOApp 2.1.0.0 started in {folder.FullName}"
 
-            Dim first = RunUpdater("Download Needed:", "Download!", "Successfully Downloaded:")
+            Dim first As (ExitCode As Integer, Output As String)
+            Using updater As New Updater()
+                updater.Answer("Download Needed:")
+                updater.ClickDownload("Successfully Downloaded:")
+                updater.Answer("Successfully Downloaded:")
+                first = updater.Finish()
+            End Using
 
             Assert.Equal(0, first.ExitCode)
-            Assert.Contains(started, first.Output)
+            Assert.Contains(Started(folder), first.Output)
             For Each served In Directory.GetFiles(server.Folder)
                 Assert.Equal(File.ReadAllBytes(served), File.ReadAllBytes(Path.Combine("AIOApp", Path.GetFileName(served))))
             Next
             Assert.Contains("TargetPath=" & Path.Combine("AIOApp", "AIOApp.exe"), File.ReadAllLines(Path.Combine("Desktop", "AIOApp.lnk")))
             Dim installedAt As Date = File.GetLastWriteTimeUtc(Path.Combine("AIOApp", "AIOApp.exe"))
 
-            Dim second = RunUpdater("Everything is Fine:")
-
-            Assert.Equal(0, second.ExitCode)
-            Assert.Contains(started, second.Output)
+            Using updater As New Updater()
+                updater.Answer("Everything is Fine:")
+                Dim second = updater.Finish()
+                Assert.Equal(0, second.ExitCode)
+                Assert.Contains(Started(folder), second.Output)
+            End Using
             Assert.Equal(installedAt, File.GetLastWriteTimeUtc(Path.Combine("AIOApp", "AIOApp.exe")))
+        End Using
+    End Sub
+
+    ' A list naming AIOApp.exe, which the server answers with 404 until the test puts it there
+    Private Shared Function ServeMissingAIOApp(server As UpdateServerProcess) As Byte()
+        Dim bytes As Byte() = File.ReadAllBytes(Built("AIOApp.exe"))
+        Dim md5 As String = BitConverter.ToString(Security.Cryptography.MD5.Create().ComputeHash(bytes)).Replace("-", "").ToLowerInvariant()
+        File.WriteAllText(Path.Combine(server.Folder, "required_files.json"),
+            $"{{""files"":[{{""name"":""AIOApp.exe"",""url"":""{server.Prefix}AIOApp.exe"",""version"":""2.1.0.0"",""size"":{bytes.Length},""md5"":""{md5}""}}]}}")
+        Return bytes
+    End Function
+
+    <Fact>
+    Public Sub AFailedDownloadIsRetriedOnceTheFileIsThere()
+        Using folder As New TestFolder(), server As New UpdateServerProcess(), updater As New Updater()
+            Dim bytes As Byte() = ServeMissingAIOApp(server)
+            updater.Answer("Download Needed:")
+            updater.ClickDownload("Download Error")
+            File.WriteAllBytes(Path.Combine(server.Folder, "AIOApp.exe"), bytes)
+            updater.Answer("Download Error")
+            updater.Answer("Successfully Downloaded:")
+
+            Dim result = updater.Finish()
+
+            Assert.Equal(0, result.ExitCode)
+            Assert.Contains(Started(folder), result.Output)
+            Assert.Equal(bytes, File.ReadAllBytes(Path.Combine("AIOApp", "AIOApp.exe")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CancelOnAFailedDownloadEndsTheUpdater()
+        Using folder As New TestFolder(), server As New UpdateServerProcess(), updater As New Updater()
+            ServeMissingAIOApp(server)
+            updater.Answer("Download Needed:")
+            updater.ClickDownload("Download Error")
+            updater.Answer("Download Error", "Escape")
+
+            Dim result = updater.Finish()
+
+            Assert.Equal(0, result.ExitCode)
+            Assert.DoesNotContain("AIOApp 2.1.0.0 started", result.Output)
+            Assert.Empty(Directory.GetFiles("AIOApp"))
         End Using
     End Sub
 End Class

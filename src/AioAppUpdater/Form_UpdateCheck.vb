@@ -302,7 +302,6 @@ Public Class Form_UpdateCheck
                              Application.Exit()
                          ElseIf e.Error IsNot Nothing Then
                              If IO.File.Exists(Me.whereToSave) Then IO.File.Delete(Me.whereToSave)
-                             Await RetryDownloadFile(File_Download_url, whereToSave, File_Name, 0)
                          End If
                      Catch ex As Exception
                          MessageBox.Show(Me, $"An unexpected error occurred: {ex.Message}", "Exception", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -345,6 +344,7 @@ Public Class Form_UpdateCheck
     ' String: This provides an error message if the download failed. If the download was successful, this string will be empty.
     Private Async Function DownloadFile(url As String, destination As String, fileName As String, fileSize As Long) As Task(Of (Boolean, String))
         Try
+            whereToSave = destination
             ' Use Label_Size To inform  user How many MB is going to be downloaded
             Label_Size.Text = $"Downloading: {fileName} ({fileSize / 1024 / 1024:F2} MB)"
 
@@ -400,7 +400,7 @@ Public Class Form_UpdateCheck
                 result = Await DownloadFile(url, destination, fileName, fileSize)
             Else
                 ' Close application if the user chooses to cancel
-                Invoke(Sub() Application.Exit())
+                Environment.Exit(0)
             End If
         End While
     End Function
