@@ -97,12 +97,16 @@ Public Class InstallTests
         End Using
     End Sub
 
-    ' A list naming AIOApp.exe, which the server answers with 404 until the test puts it there
+    ' The server's own list for AIOApp.exe, kept as its required_files.json; the file itself is taken
+    ' away, so that the server answers it with 404 until the test puts it back
     Private Shared Function ServeMissingAIOApp(server As UpdateServerProcess) As Byte()
-        Dim bytes As Byte() = File.ReadAllBytes(Built("AIOApp.exe"))
-        Dim md5 As String = BitConverter.ToString(Security.Cryptography.MD5.Create().ComputeHash(bytes)).Replace("-", "").ToLowerInvariant()
-        File.WriteAllText(Path.Combine(server.Folder, "required_files.json"),
-            $"{{""files"":[{{""name"":""AIOApp.exe"",""url"":""{server.Prefix}AIOApp.exe"",""version"":""2.1.0.0"",""size"":{bytes.Length},""md5"":""{md5}""}}]}}")
+        Dim served As String = Path.Combine(server.Folder, "AIOApp.exe")
+        File.Copy(Built("AIOApp.exe"), served)
+        Using client As New Net.WebClient()
+            File.WriteAllText(Path.Combine(server.Folder, "required_files.json"), client.DownloadString(server.Prefix & "required_files.json"))
+        End Using
+        Dim bytes As Byte() = File.ReadAllBytes(served)
+        File.Delete(served)
         Return bytes
     End Function
 
