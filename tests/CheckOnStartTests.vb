@@ -48,6 +48,13 @@ Public Class CheckOnStartTests
             Assert.True(PumpUntil(Function() answerer.Shown.Count = 2))
             Assert.Equal("Error During Download: Error occurred: Checksum mismatch for downloaded file: a.txt", answerer.Shown(1))
             Assert.False(File.Exists(Path.Combine("AIOApp", "a.txt")))
+
+            ' Download again: the file is still missing, and refused again
+            Assert.True(PumpUntil(Function() CType(GetMember(form, "btnDownload"), Button).Enabled))
+            CType(GetMember(form, "btnDownload"), Button).PerformClick()
+            Assert.True(PumpUntil(Function() answerer.Shown.Count = 3))
+            Assert.Equal(answerer.Shown(1), answerer.Shown(2))
         End Using
     End Sub
+
 End Class

@@ -282,7 +282,7 @@ Public Class Form_UpdateCheck
 
             ' Calculate download speed
             ' Update Download Speed And How Many Download Completed
-            Label_Speed.Text = $"Speed: {(e.BytesReceived / 1024 / (e.ProgressPercentage / 100)).ToString("F2")} KB/s"
+            Label_Speed.Text = $"Speed: {(e.BytesReceived / 1024 / (Date.Now - downloadStarted).TotalSeconds).ToString("F2")} KB/s"
             Label_Downloaded.Text = $"Downloaded: {(e.BytesReceived / 1024 / 1024).ToString("F2")} MB / {(e.TotalBytesToReceive / 1024 / 1024).ToString("F2")} MB"
 
         Catch ex As Exception
@@ -337,6 +337,8 @@ Public Class Form_UpdateCheck
     Dim tempFileName As String
     ' File Destination To Save 
     Dim whereToSave As String
+    ' When the download of the current file started
+    Dim downloadStarted As Date
 
 
     ' The DownloadFile function returns a Tuple (ValueTuple) containing two values:
@@ -345,6 +347,7 @@ Public Class Form_UpdateCheck
     Private Async Function DownloadFile(url As String, destination As String, fileName As String, fileSize As Long) As Task(Of (Boolean, String))
         Try
             whereToSave = destination
+            downloadStarted = Date.Now
             ' Use Label_Size To inform  user How many MB is going to be downloaded
             Label_Size.Text = $"Downloading: {fileName} ({fileSize / 1024 / 1024:F2} MB)"
 
@@ -487,31 +490,28 @@ Public Class Form_UpdateCheck
 
         Try
             If MissingFilesList.Count > 0 Then
-                Try
-                    For Each missingFile As FileMetadata In MissingFilesList
-                        If Regex.IsMatch(missingFile.name, "AioAppUpdater.exe", RegexOptions.IgnoreCase) Then
-                            Continue For
-                        End If
-                        ' Define temporary and final destination paths
-                        tempPath = GetPathInFolder(Path.GetTempPath(), missingFile.name)
-                        Await RetryDownloadFile(missingFile.url, tempPath, missingFile.name, missingFile.size)
+                For Each missingFile As FileMetadata In MissingFilesList
+                    If Regex.IsMatch(missingFile.name, "AioAppUpdater.exe", RegexOptions.IgnoreCase) Then
+                        Continue For
+                    End If
+                    ' Define temporary and final destination paths
+                    tempPath = GetPathInFolder(Path.GetTempPath(), missingFile.name)
+                    Await RetryDownloadFile(missingFile.url, tempPath, missingFile.name, missingFile.size)
 
-                        Dim filePath As String = GetPathInFolder(AppInstallationFolder, missingFile.name)
+                    Dim filePath As String = GetPathInFolder(AppInstallationFolder, missingFile.name)
 
-                        ' Delete the old file if it exists
-                        If IO.File.Exists(tempPath) Then
-                            If Not String.Equals(CalculateFileMD5(tempPath), missingFile.md5, StringComparison.OrdinalIgnoreCase) Then
-                                IO.File.Delete(tempPath)
-                                Throw New InvalidDataException($"Checksum mismatch for downloaded file: {missingFile.name}")
-                            End If
-                            If IO.File.Exists(filePath) Then IO.File.Delete(filePath)
-                            IO.File.Move(tempPath, filePath)
+                    ' Delete the old file if it exists
+                    If IO.File.Exists(tempPath) Then
+                        If Not String.Equals(CalculateFileMD5(tempPath), missingFile.md5, StringComparison.OrdinalIgnoreCase) Then
+                            IO.File.Delete(tempPath)
+                            Throw New InvalidDataException($"Checksum mismatch for downloaded file: {missingFile.name}")
                         End If
-                    Next
-                Finally
-                    ' Clear the MissingFilesList after download
-                    MissingFilesList.Clear()
-                End Try
+                        If IO.File.Exists(filePath) Then IO.File.Delete(filePath)
+                        IO.File.Move(tempPath, filePath)
+                    End If
+                Next
+                ' Clear the MissingFilesList after download
+                MissingFilesList.Clear()
             End If
 
             If MissingFilesList.Count = 0 Then
