@@ -57,4 +57,19 @@ Public Class CheckOnStartTests
         End Using
     End Sub
 
+    ' The older form, which nothing starts: an installed file of another size than the list's is offered,
+    ' not taken as up to date (were it so taken, the form would end the test run with Environment.Exit)
+    <Fact>
+    Public Sub OlderFormOffersAFileThatDiffersFromTheList()
+        Using folder As New TestFolder(), server As New UpdateServerProcess(), answerer As New MessageBoxAnswerer(), form As New AIO_App_Updater.Form_UpdateCheck()
+            File.WriteAllText(Path.Combine(server.Folder, "one.txt"), "22")
+            Directory.CreateDirectory("AIOApp")
+            File.WriteAllText(Path.Combine("AIOApp", "one.txt"), "1")
+
+            form.Show()
+
+            Assert.True(PumpUntil(Function() CType(GetMember(form, "Label_Update"), Label).Text.StartsWith("Update Available")))
+            Assert.Empty(answerer.Shown)
+        End Using
+    End Sub
 End Class

@@ -14,6 +14,7 @@ Public Class Form_UpdateCheck
 
     Private Property File_Download_url As String
     Private whereToSave As String
+    Private downloadStarted As Date
     Private tempPath As String
     Private tempFileName As String
     Private Property requiredFiles As List(Of FileMetadata)
@@ -30,8 +31,8 @@ Public Class Form_UpdateCheck
             For Each proc In processes
                 proc.Kill()
                 proc.WaitForExit()
-                If File.Exists("AIOApp.exe") Then
-                    File.Delete("AIOApp.exe")
+                If File.Exists(Path.Combine(AppInstallationFolder, "AIOApp.exe")) Then
+                    File.Delete(Path.Combine(AppInstallationFolder, "AIOApp.exe"))
                 End If
             Next
             Console.WriteLine("Process terminated successfully.")
@@ -70,7 +71,7 @@ Public Class Form_UpdateCheck
         Try
             Console.WriteLine($"Client_DownloadProgressChanged : progress : {e.ProgressPercentage}% : {e.BytesReceived}/{e.TotalBytesToReceive} bytes")
             ProgressBar1.Value = e.ProgressPercentage
-            Label_Speed.Text = $"Speed: {(e.BytesReceived / 1024 / (e.ProgressPercentage / 100)).ToString("F2")} KB/s"
+            Label_Speed.Text = $"Speed: {(e.BytesReceived / 1024 / (Date.Now - downloadStarted).TotalSeconds).ToString("F2")} KB/s"
             Label_Downloaded.Text = $"Downloaded: {(e.BytesReceived / 1024 / 1024).ToString("F2")} MB / {(e.TotalBytesToReceive / 1024 / 1024).ToString("F2")} MB"
         Catch ex As Exception
             Console.WriteLine($"Client_DownloadProgressChanged : error : {ex.Message} : {ex.StackTrace}")
@@ -114,7 +115,7 @@ Public Class Form_UpdateCheck
         Console.WriteLine("Form_UpdateCheck_Load : status : Form loaded. Checking for missing files.")
         Try
             ' Download and parse the JSON file
-            Dim wrapper = Await DownloadAndParseJsonFromUrl("https://updates.example/AIOApp/Dl/required_files.json")
+            Dim wrapper = Await DownloadAndParseJsonFromUrl(If(Environment.GetEnvironmentVariable("AIOAPP_FILE_LIST_URL"), "https://updates.example/AIOApp/Dl/required_files.json"))
             If wrapper Is Nothing OrElse wrapper.files Is Nothing OrElse wrapper.files.Count = 0 Then
                 Console.WriteLine("Form_UpdateCheck_Load : requiredFiles : error : No files specified in the JSON file.")
                 Throw New InvalidOperationException("No files specified in the JSON file.")
@@ -125,7 +126,7 @@ Public Class Form_UpdateCheck
             ' Check and download files
             Await CheckAndDownloadFiles()
 
-            If AreRequiredFilesPresent(requiredFiles) Then
+            If MissingFilesList.Count = 0 AndAlso AreRequiredFilesPresent(requiredFiles) Then
                 Label_Update.Text = "All files are present and Updated. No Need To Download."
                 MessageBox.Show("All Files Are Present. Click OK to Run The Application From: " & vbCrLf & Path.Combine(AppInstallationFolder, "AIOApp.exe"), "Success", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                 StartApplication()
@@ -282,6 +283,8 @@ Public Class Form_UpdateCheck
 
     Private Async Function DownloadFile(url As String, destination As String) As Task(Of Boolean)
         Try
+            whereToSave = destination
+            downloadStarted = Date.Now
             Using client As New WebClient()
                 AddHandler client.DownloadProgressChanged, AddressOf Client_DownloadProgressChanged
                 AddHandler client.DownloadFileCompleted, AddressOf Client_DownloadFileCompleted
@@ -307,7 +310,7 @@ Public Class Form_UpdateCheck
                 success = Await DownloadFile(url, destination)
             Else
                 Console.WriteLine("RetryDownloadFile : cancel : User chose to cancel download. Exiting application.")
-                Application.Exit()
+                Environment.Exit(0)
                 Return
             End If
         End While
@@ -333,7 +336,6 @@ Public Class Form_UpdateCheck
                     File.Delete(whereToSave)
                     Console.WriteLine($"Client_DownloadFileCompleted : cleanup : Incomplete file {whereToSave} deleted.")
                 End If
-                Await RetryDownloadFile(File_Download_url, whereToSave)
             Else
                 Console.WriteLine("Client_DownloadFileCompleted : status : Download completed successfully.")
             End If
