@@ -311,12 +311,11 @@ Public Class Form_UpdateCheck
             Else
                 Console.WriteLine("RetryDownloadFile : cancel : User chose to cancel download. Exiting application.")
                 Environment.Exit(0)
-                Return
             End If
         End While
     End Function
 
-    Private Async Sub Client_DownloadFileCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
+    Private Sub Client_DownloadFileCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
         Try
             If e.Cancelled Then
                 Console.WriteLine("Client_DownloadFileCompleted : status : Download cancelled.")

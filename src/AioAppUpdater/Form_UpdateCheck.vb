@@ -291,7 +291,7 @@ Public Class Form_UpdateCheck
     End Sub
 
     Private Sub Client_DownloadFileCompleted(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs)
-        Task.Run(Async Function()
+        Task.Run(Sub()
                      Try
                          If e.Cancelled Then
                              ' Handle cancellation
@@ -307,7 +307,7 @@ Public Class Form_UpdateCheck
                          MessageBox.Show(Me, $"An unexpected error occurred: {ex.Message}", "Exception", MessageBoxButtons.OK, MessageBoxIcon.Error)
                          Application.Exit()
                      End Try
-                 End Function).Wait()
+                 End Sub).Wait()
     End Sub
 
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
