@@ -123,8 +123,8 @@ Public Class Form_UpdateCheck
 
             requiredFiles = wrapper.files
 
-            ' Check and download files
-            Await CheckAndDownloadFiles()
+            ' Check for missing files
+            Await CheckForMissingFiles()
 
             If MissingFilesList.Count = 0 AndAlso AreRequiredFilesPresent(requiredFiles) Then
                 Label_Update.Text = "All files are present and Updated. No Need To Download."
@@ -189,7 +189,7 @@ Public Class Form_UpdateCheck
 
         KillProcess()
         Try
-            Await CheckAndDownloadFiles()
+            Await CheckForMissingFiles()
 
             If MissingFilesList.Count > 0 Then
                 For Each missingFile In MissingFilesList
@@ -228,7 +228,7 @@ Public Class Form_UpdateCheck
         Return fullPath
     End Function
 
-    Private Async Function CheckAndDownloadFiles() As Task
+    Private Async Function CheckForMissingFiles() As Task
         Try
             ' Clear the list of missing files before starting a new check
             MissingFilesList.Clear()
