@@ -235,7 +235,6 @@ Public Class Form_UpdateCheck
 
             For Each fileItem In requiredFiles
                 Dim filePath As String = Path.Combine(AppInstallationFolder, fileItem.name)
-                Dim tempFilePath As String = Path.Combine(Path.GetTempPath(), fileItem.name)
 
                 Dim existingVersion As Version = Nothing
                 Dim existingSize As Long = 0

@@ -101,7 +101,6 @@ Public Class Form_UpdateCheck
             For Each file As FileMetadata In online_requiredFiles_list
                 Dim appFilePath As String = GetPathInFolder(AppInstallationFolder, file.name)
                 Dim tempFilePath As String = GetPathInFolder(Path.GetTempPath(), file.name)
-                Dim fileName As String = file.name
                 Dim offline_version As Version = Nothing
                 Dim offline_size As Long = 0
                 Dim offline_md5 As String = Nothing
