@@ -12,7 +12,6 @@ Public Class Form_UpdateCheck
         End Get
     End Property
 
-    Private Property File_Download_url As String
     Private whereToSave As String
     Private downloadStarted As Date
     Private tempPath As String

@@ -10,9 +10,6 @@ Imports Newtonsoft.Json
 Namespace AioAppUpdater
 Public Class Form_UpdateCheck
 
-    ' WillBeDownload File, from github json file info
-    Private Property File_Name As String
-
     ' File destination on computer
     Private ReadOnly Property AppInstallationFolder As String
         Get
@@ -27,10 +24,6 @@ Public Class Form_UpdateCheck
             Return Path.Combine(AppInstallationFolder, $"AIOApp.exe")
         End Get
     End Property
-
-    ' WillBeDownload File, from github json file info
-    Private Property File_Download_url As String
-
 
     ' All Required File Online List
     Private Property online_requiredFiles_list As List(Of FileMetadata)
